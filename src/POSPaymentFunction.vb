@@ -1,6 +1,5 @@
 Imports System.Data
 Imports System.Data.OleDb
-Imports System.String
 Imports Microsoft.VisualBasic
 Imports MySql.Data.MySqlClient
 Imports System.Windows.Forms
@@ -136,7 +135,7 @@ Public Class POSPaymentFunction
         ' PayTypeID 20 it becomes "1, 20, 21, 22": purse uses 20, coupon uses 21 and point uses
         ' 22. The three card payment types must therefore have consecutive IDs.
         tscKey = 1 & ", " & newPayTypeID & ", " & (newPayTypeID + 1) & ", " & (newPayTypeID + 2)
-        dtPayment = FrontUtil.clsUtilData.ListSpecificPaymentDataTable(dbUtil, conn, tscKey)
+        dtPayment = clsOtherPaymentSQL.GetTSCAndCashPaymentDetail(conn, newPayTypeID, newPayTypeID + 1, newPayTypeID + 2)
 
         ' Only amounts above zero create a payment line, so a split with no coupon or point part
         ' adds only a purse line.
