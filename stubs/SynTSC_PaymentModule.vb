@@ -39,7 +39,7 @@ Namespace SynTSC_PaymentModule
                 Coupons.Add(New TSC_RedeemCoupon With {.szCouponName = c.@Name, .iQty = CInt(c.@Qty), _
                                                        .fBahtEach = Dec(c.@Baht), .szExpireDate = c.@ExpireDate})
             Next
-            PointQty = If(card.<Point>.@Qty Is Nothing, 0, CInt(card.<Point>.@Qty))
+            PointQty = CInt(Dec(card.<Point>.@Qty))
             PointBahtEach = Dec(card.<Point>.@Baht)
         End Sub
 
