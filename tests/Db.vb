@@ -12,17 +12,13 @@ Module Db
         Dim conn As New MySqlConnection(If(Environment.GetEnvironmentVariable("POSPAYMENT_DB"), _
             "Server=127.0.0.1;Port=3306;Database=pospayment;Uid=pos;Pwd=pospass;SslMode=None;CharSet=utf8mb4"))
         conn.Open()
-        Exec(conn, "Delete From OrderTransactionFront; Delete From Session; Delete From PayType; Delete From TSC_PaymentTransaction; " & _
+        Using cmd As New MySqlCommand("Delete From OrderTransactionFront; Delete From Session; Delete From PayType; Delete From TSC_PaymentTransaction; " & _
                    "Delete From TSC_VoidTransaction; Delete From TSC_RedeemCouponDetail; Delete From TSC_RedeemPointDetail; " & _
-                   "Delete From TSC_IssueCouponDetail; Delete From TSC_IssuePointDetail; Delete From TSC_TransactionFooter; " & sql)
-        Return conn
-    End Function
-
-    Public Sub Exec(ByVal conn As MySqlConnection, ByVal sql As String)
-        Using cmd As New MySqlCommand(sql, conn)
+                   "Delete From TSC_IssueCouponDetail; Delete From TSC_IssuePointDetail; Delete From TSC_TransactionFooter; " & sql, conn)
             cmd.ExecuteNonQuery()
         End Using
-    End Sub
+        Return conn
+    End Function
 
     ''' <summary>Each row of the query as its values joined by commas.</summary>
     Public Function Rows(ByVal conn As MySqlConnection, ByVal sql As String) As String()
