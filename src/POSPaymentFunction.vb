@@ -150,17 +150,16 @@ Public Class POSPaymentFunction
         If (xReturnConnectTSC.fTotalBahtPayCoupon > 0) Then
             paymentTypeIndex = GetPaymentTypeIndexInDataTable(dtPayment, newPayTypeID + 1)
 
-            payLineText = "TSC Coupon"
-            payLineText = xReturnConnectTSC.szSVC_CardNo
+            payLineText = "TSC Coupon "
+            payLineText = payLineText & xReturnConnectTSC.szSVC_CardNo & " "
             For c = 0 To xReturnConnectTSC.xRedeemCouponDetail.Count - 1
-                ' Coupon names are appended straight after the card number with no separator
-                ' between them.
+                ' Coupon names follow the card number, each one ending in ", ".
                 payLineText = payLineText & xReturnConnectTSC.xRedeemCouponDetail(c).szCouponName & ", "
             Next
             If xReturnConnectTSC.xRedeemCouponDetail.Count > 0 Then
-                ' This removes the trailing ", " left by the loop. For example, "NoA, B, " becomes
-                ' "NoA, B". It runs only when at least one coupon was added, so a line with no
-                ' coupons keeps its full text.
+                ' This removes the trailing ", " left by the loop. For example,
+                ' "TSC Coupon No A, B, " becomes "TSC Coupon No A, B". It runs only when at least one
+                ' coupon was added, so a line with no coupons keeps its full text.
                 payLineText = Mid(payLineText, 1, Len(payLineText) - 2)
             End If
             ' TSC_FOOTERLINETYPE is used here as a length limit, so the coupon line keeps at most

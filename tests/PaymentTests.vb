@@ -22,7 +22,7 @@ Public Class PaymentTests
         Using conn = OpenWith(Data)
             Dim list As New List(Of PaymentDetail_Data)
             Assert.True(Pay(conn, list, 20))
-            Assert.Equal({"20 120 9876543210", "21 150 9876543210Coffee", "22 100 TSC Point 9876543210", "1 130 "}, Lines(list))
+            Assert.Equal({"20 120 9876543210", "21 150 TSC Coupon 9876543210 Coffee", "22 100 TSC Point 9876543210", "1 130 "}, Lines(list))
             Assert.Equal({"7,1,T01,2-7,9876543210,120.00,0.00"}, Rows(conn, "Select * From TSC_PaymentTransaction"))
             Assert.Equal({"7,1,1,Coffee,2027/01/31,3,0"}, Rows(conn, "Select * From TSC_RedeemCouponDetail"))
             Assert.Equal({"7,1,1,100,0"}, Rows(conn, "Select * From TSC_RedeemPointDetail"))
@@ -36,7 +36,7 @@ Public Class PaymentTests
                               "Alter Table PayType Drop MinimumCanPayPrice, Drop MaximumCanPayPrice, Drop NoPrintReceiptCopy, Drop IsVoidFromEDC, Drop PayTypeProperty;")
             Dim list As New List(Of PaymentDetail_Data)
             Assert.True(Pay(conn, list, 20))
-            Assert.Equal({"20 120 9876543210", "21 150 9876543210Coffee", "22 100 TSC Point 9876543210", "1 130 "}, Lines(list))
+            Assert.Equal({"20 120 9876543210", "21 150 TSC Coupon 9876543210 Coffee", "22 100 TSC Point 9876543210", "1 130 "}, Lines(list))
         End Using
     End Sub
 
