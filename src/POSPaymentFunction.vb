@@ -107,7 +107,6 @@ Public Class POSPaymentFunction
         Dim clsTSC As SynTSC_PaymentModule.SynTSC_PaymentLib
         Dim totalSession As Integer
         Dim newPayTypeID As Integer
-        Dim tscKey As String
 
         Dim payLineText As String
         Dim dtPayment As DataTable
@@ -134,7 +133,6 @@ Public Class POSPaymentFunction
         ' The lookup list is cash (PayTypeID 1) plus this card type and the two IDs after it. For
         ' PayTypeID 20 it becomes "1, 20, 21, 22": purse uses 20, coupon uses 21 and point uses
         ' 22. The three card payment types must therefore have consecutive IDs.
-        tscKey = 1 & ", " & newPayTypeID & ", " & (newPayTypeID + 1) & ", " & (newPayTypeID + 2)
         dtPayment = clsOtherPaymentSQL.GetTSCAndCashPaymentDetail(conn, newPayTypeID, newPayTypeID + 1, newPayTypeID + 2)
 
         ' Only amounts above zero create a payment line, so a split with no coupon or point part
@@ -184,7 +182,7 @@ Public Class POSPaymentFunction
         If (xReturnConnectTSC.fExtraBahtPayCash > 0) Then
 
             ' Any extra amount the customer pays in cash goes on the ordinary cash type (PayTypeID
-            ' 1). That is why 1 is always part of tscKey.
+            ' 1). That is why the lookup always includes PayTypeID 1.
             paymentTypeIndex = GetPaymentTypeIndexInDataTable(dtPayment, 1)
             Call POSTypeClass.PaymentDetail_Data.InsertOrUpdatePayByCashDetailInList(arrayPayDetail, dtPayment, paymentTypeIndex, _
                                                                                      xReturnConnectTSC.fExtraBahtPayCash, 0, shopVAT)
