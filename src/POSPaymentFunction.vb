@@ -12,7 +12,7 @@ Imports pRoMiSeUtil
 
 Public Class POSPaymentFunction
 
-    Private Const TSC_FOOTERLINETYPE = 100
+    Private Const TSC_PAYLINEMAXLENGTH = 100
 
     Private clsOtherPaymentSQL As OtherPaymentSQL
 
@@ -160,9 +160,8 @@ Public Class POSPaymentFunction
                 ' coupon was added, so a line with no coupons keeps its full text.
                 payLineText = Mid(payLineText, 1, Len(payLineText) - 2)
             End If
-            ' TSC_FOOTERLINETYPE is used here as a length limit, so the coupon line keeps at most
-            ' its first 100 characters.
-            payLineText = Mid(payLineText, 1, TSC_FOOTERLINETYPE)
+            ' The coupon line keeps at most its first 100 characters.
+            payLineText = Mid(payLineText, 1, TSC_PAYLINEMAXLENGTH)
 
             Call POSTypeClass.PaymentDetail_Data.InsertOrUpdatePayByCMCashCouponAndOtherDetailInList(arrayPayDetail, dtPayment, paymentTypeIndex, xReturnConnectTSC.fTotalBahtPayCoupon, _
                                                                 payLineText, shopVAT)
