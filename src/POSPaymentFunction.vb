@@ -97,7 +97,7 @@ Public Class POSPaymentFunction
     End Function
 
     Private Function PayByThaiSmartCard(ByVal dbUtil As POSMySQL.POSControl.CDBUtil, ByVal conn As MySqlConnection, _
-                                        ByVal transID As Integer, ByVal comID As Integer, ByVal tscComID As Integer, ByVal shopID As Integer, _
+                                        ByVal transID As Integer, ByVal comID As Integer, ByVal currentComID As Integer, ByVal shopID As Integer, _
                                         ByVal arrayPayDetail As List(Of POSTypeClass.PaymentDetail_Data), ByVal rPayType As DataRow, _
                                         ByVal shopVAT As Decimal, ByVal totalPayPrice As Decimal) As Boolean
 
@@ -118,7 +118,7 @@ Public Class POSPaymentFunction
 
         ' Payment and void both build a fresh SynTSC_PaymentLib. They load its config XML first
         ' and pass it the session count and the current staff ID.
-        totalSession = clsOtherPaymentSQL.GetTotalSessionInDay(conn, transID, comID, tscComID)
+        totalSession = clsOtherPaymentSQL.GetTotalSessionInDay(conn, transID, comID, currentComID)
         Call SynTSC_PaymentModule.ClassLib.LoadConfigXml()
         clsTSC = New SynTSC_PaymentLib(Nothing, conn, dbUtil, comID, transID, totalSession, FrontUtil.clsUtilData.POSStaffData.iStaffID)
         ' If the card command fails, this returns False before anything is added to
